@@ -106,10 +106,9 @@ Public Class SQLBackupService
    
     Protected Overrides Sub OnStart(ByVal args() As String)
         Try
-            ' VB Replace compares case-sensitively by default, so the path reduces to the folder
-            ' only when the executable name matches this exact casing. The folder keeps its
-            ' trailing backslash.
-            strAppPath = Replace(System.Environment.GetCommandLineArgs(0), "sqlbackupsrvs.exe", "")
+            ' The folder of this exe, whatever host runs it and however its name is cased. The
+            ' folder keeps its trailing separator.
+            strAppPath = Replace(System.Reflection.Assembly.GetExecutingAssembly().Location, "sqlbackupsrvs.exe", "", Compare:=CompareMethod.Text)
             mstrXmlDoc = strAppPath & "sqlbakconf.xml"
             If bolDebug Then
                 WriteEventLog("SqlBackupService started reading configuration file " & mstrXmlDoc)
@@ -202,7 +201,6 @@ Public Class SQLBackupService
             ' ReadInnerXml returns the raw markup, so a value that contains & or < comes back
             ' escaped as &amp; or &lt;. This matters for passwords.
             strIntervalTime = myXmlNodeReader.ReadInnerXml()
-            strIntervalTime = "00:01"
 
             myXmlNodeReader = New XmlNodeReader(myXmlDocument.SelectSingleNode("config/params/sqlmachine"))
             myXmlNodeReader.Read()
