@@ -5,5 +5,5 @@ set -eo pipefail
 cd "$(dirname "$0")"
 dotnet build tests/Tests.vbproj -nologo -v q
 cd tests/bin/Debug/net48
-unshare -n sh -c 'ip link set lo up && MONO_IOMAP=all xvfb-run -a mono xunit.console.exe Tests.dll -noappdomain -parallel none' 2>&1 |
+unshare -n sh -c 'ip link set lo up && MONO_IOMAP=all xvfb-run -a mono --debug xunit.console.exe Tests.dll -noappdomain -parallel none' 2>&1 |
   tee /dev/stderr | awk '/Tests  Total:/ { gsub(/,/, ""); print $3 - $5 - $7 - $9 " passed, " $5 + $7 " failed" }'

@@ -15,12 +15,27 @@ Friend Module Window
     ''' <summary>The stand-in Windows folder, the current folder of the README's start command.</summary>
     Friend ReadOnly WindowsFolder As String = Path.GetFullPath(Path.Combine(Application.StartupPath, "../../../../stubs/windows"))
 
+    ''' <summary>Where the stand-in InstallUtil records services for these tests.</summary>
+    Friend ReadOnly RecordFile As String = Path.Combine(Application.StartupPath, "services.txt")
+
     Friend Function Open() As Form
         Environment.CurrentDirectory = WindowsFolder
+        Environment.SetEnvironmentVariable("SERVICE_RECORD", RecordFile)
         Dim f As New WinSrvsMonitor.frmMaster
         f.Show()
         Application.DoEvents()
         Return f
+    End Function
+
+    ''' <summary>Runs InstallUtil of the stand-in Windows folder in the tests' folder, as srv.bat does.</summary>
+    Friend Function RunInstallUtil(args As String) As Integer
+        Environment.SetEnvironmentVariable("SERVICE_RECORD", RecordFile)
+        Dim run As New Diagnostics.ProcessStartInfo("mono", Path.Combine(WindowsFolder, "Microsoft.NET/Framework/v4.0.30319/InstallUtil.exe") & " " & args)
+        run.UseShellExecute = False
+        run.WorkingDirectory = Application.StartupPath
+        Dim p As Diagnostics.Process = Diagnostics.Process.Start(run)
+        p.WaitForExit()
+        Return p.ExitCode
     End Function
 
     Friend Function Ctl(Of T As Control)(f As Form, name As String) As T
