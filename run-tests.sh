@@ -3,7 +3,7 @@
 # and Xvfb, inside a network namespace of its own where only loopback is up.
 set -eo pipefail
 cd "$(dirname "$0")"
-dotnet build tests/Tests.vbproj -nologo -v q -clp:ErrorsOnly
+dotnet build tests/Tests.vbproj -nologo -v q -clp:ErrorsOnly\;NoSummary
 cd tests/bin/Debug/net48
 unshare -n sh -c 'ip link set lo up && MONO_IOMAP=all xvfb-run -a mono --debug xunit.console.exe Tests.dll -noappdomain -parallel none' 2>&1 |
   tee /dev/stderr | awk '/Tests  Total:/ { gsub(/,/, ""); print $3 - $5 - $7 - $9 " passed, " $5 + $7 " failed" }'

@@ -427,8 +427,8 @@ Public Class SQLBackupService
             If intReturnValue > 0 Then
                 For intCounter = 0 To intReturnValue - 1
                     ' Removing the prefix works only when the configured directory has no trailing
-                    ' backslash. Otherwise the whole path is kept as the file name.
-                    strOrginalFilename = strFileNames(intCounter).Replace(strDirectoryName & "\", "")
+                    ' separator. Otherwise the whole path is kept as the file name.
+                    strOrginalFilename = strFileNames(intCounter).Replace(strDirectoryName & Path.DirectorySeparatorChar, "")
                     ' The comparison is case-sensitive, so only files ending in lower-case ".dat"
                     ' are uploaded.
                     If Right(strOrginalFilename, 4) = ".dat" Then
@@ -655,7 +655,7 @@ Public Class SQLBackupService
         Try
             HostIP = Dns.Resolve(strFTPServer).AddressList(0)
             commandSocket = New System.Net.Sockets.Socket( _
-                AddressFamily.Unspecified, _
+                HostIP.AddressFamily, _
                 SocketType.Stream, _
                 ProtocolType.Tcp)
             ' A port value that is not numeric makes CType throw. The connection is then marked
