@@ -70,7 +70,8 @@ Public Class Server
                         tds.Write(reply.ToArray())
                         If database Is Nothing Then Exit Do
                     ElseIf database IsNot Nothing AndAlso type = TdsStream.SqlBatch Then
-                        Dim text As String = Encoding.Unicode.GetString(message, HeadersLength(message), message.Length - HeadersLength(message))
+                        Dim headers As Integer = HeadersLength(message)
+                        Dim text As String = Encoding.Unicode.GetString(message, headers, message.Length - headers)
                         tds.Write(Execute(text, New Dictionary(Of String, String), database, False))
                     ElseIf database IsNot Nothing AndAlso type = TdsStream.Rpc Then
                         tds.Write(ExecuteRpc(message, database))
@@ -149,18 +150,11 @@ Public Class Server
         Return Execute(values(0).Value, parameters, database, True)
     End Function
 
-    ''' <summary>A parameter's TYPE_INFO and value: the character types and int.</summary>
+    ''' <summary>A parameter's TYPE_INFO and value: nvarchar, the type of the service's strings.</summary>
     Private Shared Function ReadValue(ByVal r As BinaryReader) As String
         Dim type As Byte = r.ReadByte()
         Select Case type
-            Case &H26
-                r.ReadByte()
-                Dim length As Integer = r.ReadByte()
-                If length = 0 Then Return Nothing
-                Dim bytes As Byte() = r.ReadBytes(length)
-                Array.Resize(bytes, 8)
-                Return BitConverter.ToInt64(bytes, 0).ToString()
-            Case &HE7, &HEF, &HA7, &HAF
+            Case &HE7
                 Dim maxLength As Integer = r.ReadUInt16()
                 r.ReadBytes(5)
                 Dim data As Byte()
@@ -179,7 +173,7 @@ Public Class Server
                     If length = &HFFFF Then Return Nothing
                     data = r.ReadBytes(length)
                 End If
-                Return If(type = &HE7 OrElse type = &HEF, Encoding.Unicode.GetString(data), Encoding.GetEncoding(1252).GetString(data))
+                Return Encoding.Unicode.GetString(data)
             Case Else
                 Throw New NotSupportedException("The stand-in takes no parameter of TDS type &H" & Hex(type) & ".")
         End Select
@@ -199,13 +193,13 @@ Public Class Server
             If statement = "" Then Continue For
             Dim found As Match = Nothing
             For kind As Integer = 0 To Statements.Length - 1
-                If Statements(kind).IsMatch(statement) Then
-                    found = Statements(kind).Match(statement)
+                found = Statements(kind).Match(statement)
+                If found.Success Then
                     batch.Add(New KeyValuePair(Of Integer, Match)(kind, found))
                     Exit For
                 End If
             Next
-            If found Is Nothing Then
+            If Not found.Success Then
                 reply.Error(102, 15, "Incorrect syntax near '" & statement & "'.", n + 1)
                 reply.Done(&HFD, False, True)
                 Return reply.ToArray()
