@@ -18,9 +18,9 @@ Friend Module Service
         End Get
     End Property
 
-    ''' <summary>A new empty folder whose path has no dot.</summary>
+    ''' <summary>A new empty folder whose path has a dot.</summary>
     Friend Function NewFolder() As String
-        Dim dir As String = Path.Combine(Path.GetTempPath(), "bak" & Guid.NewGuid().ToString("N"))
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "bak." & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(dir)
         Return dir
     End Function

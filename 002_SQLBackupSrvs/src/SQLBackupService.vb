@@ -899,16 +899,13 @@ Public Class SQLBackupService
         Dim strSourceName As String
         Dim strDestName As String
         Dim strTmpName As String
-        Dim strNewName() As String
 
         Try
             strFileNames = Directory.GetFiles(strSqlSourceDir, "*.dat")
             For Each strSourceName In strFileNames
                 strTmpName = strSourceName
-                ' Only the text before the first dot in the full path is kept. "C:\bak\sales.dat"
-                ' becomes "C:\bak\sales_" plus the date digits plus ".bkf".
-                strNewName = strSourceName.Split(".")
-                strDestName = strNewName(0) & "_" & Month(DateTime.Now()).ToString & Day(DateTime.Now()).ToString & Year(DateTime.Now()).ToString & ".bkf"
+                ' "C:\bak\sales.dat" becomes "C:\bak\sales_" plus the date digits plus ".bkf".
+                strDestName = Left(strSourceName, strSourceName.Length - 4) & "_" & Month(DateTime.Now()).ToString & Day(DateTime.Now()).ToString & Year(DateTime.Now()).ToString & ".bkf"
                 ' Rename throws if the target already exists. Because the loop sits inside the
                 ' Try, the remaining files are then left unrenamed.
                 Rename(strTmpName, strDestName)
