@@ -3,7 +3,7 @@ Public Class SqlBackupTests
 
     Private ReadOnly data As String = NewFolder()
     Private ReadOnly bak As String = NewFolder()
-    Private ReadOnly sql As New SqlServerStub.Server("sa", "secret", data)
+    Private ReadOnly sql As New SqlServerStub.Server("sa", "se&cret<", data)
     Private ReadOnly machine As String = "127.0.0.1," & sql.Start(0)
     Private ReadOnly random As New Random
 
@@ -24,7 +24,7 @@ Public Class SqlBackupTests
         Dim b As Byte() = NewDatabase("b")
         NewDatabase("c")
 
-        RunOnce(ThisMinute(), machine, "sa", "secret", bak, "", "", "", "", "")
+        RunOnce(ThisMinute(), machine, "sa", "se&cret<", bak, "", "", "", "", "")
 
         ' With no FTP settings the service then renames each .dat to .bkf.
         Assert.Equal({"a_" & DateSuffix & ".bkf", "b_" & DateSuffix & ".bkf"},

@@ -61,11 +61,11 @@ Friend Module Window
         Application.DoEvents()
     End Sub
 
-    ''' <summary>Writes sqlbakconf.xml with the given values, in the order of Elements.</summary>
+    ''' <summary>Writes sqlbakconf.xml with the given values, escaped, in the order of Elements.</summary>
     Friend Sub WriteConfig(ParamArray values As String())
         Dim xml As String = "<?xml version=""1.0""?><config><params>"
         For i As Integer = 0 To Elements.Length - 1
-            xml &= "<" & Elements(i) & ">" & values(i) & "</" & Elements(i) & ">"
+            xml &= "<" & Elements(i) & ">" & Security.SecurityElement.Escape(values(i)) & "</" & Elements(i) & ">"
         Next
         File.WriteAllText(ConfigFile, xml & "</params></config>")
     End Sub

@@ -37,7 +37,7 @@ Public Class WindowSettingsTests
             File.Delete(ConfigFile)
             Dim f As Form = OpenWindow()
             SelectTab(f, tab(0))
-            Dim values As String() = {"0" & tab(0) & ":30", "sql" & tab(0), "user" & tab(0), "pw" & tab(0), "/bak" & tab(0),
+            Dim values As String() = {"0" & tab(0) & ":30", "sql" & tab(0), "user" & tab(0), "p&w<" & tab(0), "/bak" & tab(0),
                                       "ftp" & tab(0), "fuser" & tab(0), "fpw" & tab(0), "21" & tab(0), "/dest" & tab(0)}
             For i As Integer = 0 To Fields.Length - 1
                 Type(f, Fields(i), values(i))
@@ -49,6 +49,32 @@ Public Class WindowSettingsTests
                 Assert.Equal(values(i), Text(reopened, Fields(i)))
             Next
         Next
+    End Sub
+
+    <Fact>
+    Public Sub ApplyThatCannotWriteTheConfigFileSaysSo()
+        ' A folder stands where the file would be written.
+        Directory.CreateDirectory(ConfigFile)
+        Try
+            Dim f As Form = OpenWindow()
+            SelectTab(f, 1)
+            Type(f, "txtMachine", "sqlhost")
+            Dim shown As New List(Of String)
+            Dim closer As New Windows.Forms.Timer With {.Interval = 200}
+            AddHandler closer.Tick, Sub()
+                                        For Each other As Form In Application.OpenForms.Cast(Of Form).Where(Function(o) o IsNot f).ToList()
+                                            shown.Add(other.Text)
+                                            other.Close()
+                                        Next
+                                    End Sub
+            closer.Start()
+            Click(f, "Apply_Button2")
+            closer.Stop()
+
+            Assert.NotEmpty(shown)
+        Finally
+            Directory.Delete(ConfigFile)
+        End Try
     End Sub
 
     <Fact>

@@ -152,48 +152,47 @@ Public Class clsConfXml
                 ' is logged and not rethrown, and fields set before the failing step keep their
                 ' new values.
                 myXmlNodeReader = New XmlNodeReader(myXmlDocument.SelectSingleNode("config/params/processtime"))
-                ' Read moves the reader onto the element itself. Without it, ReadInnerXml returns
+                ' Read moves the reader onto the element itself. Without it, ReadString returns
                 ' an empty string.
                 myXmlNodeReader.Read()
-                ' ReadInnerXml returns markup, not text. A value stored as "a&b" comes back as
-                ' "a&amp;b".
-                mstrProcessTime = myXmlNodeReader.ReadInnerXml()
+                ' ReadString returns the text, so a value stored as "a&amp;b" comes back as "a&b".
+                mstrProcessTime = myXmlNodeReader.ReadString()
 
                 myXmlNodeReader = New XmlNodeReader(myXmlDocument.SelectSingleNode("config/params/sqlmachine"))
                 myXmlNodeReader.Read()
-                strSQLServer = myXmlNodeReader.ReadInnerXml()
+                strSQLServer = myXmlNodeReader.ReadString()
 
                 myXmlNodeReader = New XmlNodeReader(myXmlDocument.SelectSingleNode("config/params/sqlusername"))
                 myXmlNodeReader.Read()
-                strServerUsername = myXmlNodeReader.ReadInnerXml()
+                strServerUsername = myXmlNodeReader.ReadString()
 
                 myXmlNodeReader = New XmlNodeReader(myXmlDocument.SelectSingleNode("config/params/sqlpassword"))
                 myXmlNodeReader.Read()
-                strServerPassword = myXmlNodeReader.ReadInnerXml()
+                strServerPassword = myXmlNodeReader.ReadString()
 
                 myXmlNodeReader = New XmlNodeReader(myXmlDocument.SelectSingleNode("config/params/backupdir"))
                 myXmlNodeReader.Read()
-                strBackupDir = myXmlNodeReader.ReadInnerXml()
+                strBackupDir = myXmlNodeReader.ReadString()
 
                 myXmlNodeReader = New XmlNodeReader(myXmlDocument.SelectSingleNode("config/params/ftpmachine"))
                 myXmlNodeReader.Read()
-                strFTPServer = myXmlNodeReader.ReadInnerXml()
+                strFTPServer = myXmlNodeReader.ReadString()
 
                 myXmlNodeReader = New XmlNodeReader(myXmlDocument.SelectSingleNode("config/params/ftpusername"))
                 myXmlNodeReader.Read()
-                strFTPUsername = myXmlNodeReader.ReadInnerXml()
+                strFTPUsername = myXmlNodeReader.ReadString()
 
                 myXmlNodeReader = New XmlNodeReader(myXmlDocument.SelectSingleNode("config/params/ftppassword"))
                 myXmlNodeReader.Read()
-                strFTPPassword = myXmlNodeReader.ReadInnerXml()
+                strFTPPassword = myXmlNodeReader.ReadString()
 
                 myXmlNodeReader = New XmlNodeReader(myXmlDocument.SelectSingleNode("config/params/ftpport"))
                 myXmlNodeReader.Read()
-                strFTPPort = myXmlNodeReader.ReadInnerXml()
+                strFTPPort = myXmlNodeReader.ReadString()
 
                 myXmlNodeReader = New XmlNodeReader(myXmlDocument.SelectSingleNode("config/params/ftpdestdir"))
                 myXmlNodeReader.Read()
-                strFTPDestDir = myXmlNodeReader.ReadInnerXml()
+                strFTPDestDir = myXmlNodeReader.ReadString()
 
             Catch expXmlError As Exception
 
@@ -210,8 +209,8 @@ Public Class clsConfXml
 
     ''' <summary>
     ''' The writer replaces the whole file with the current field values. The element names and the
-    ''' config/params nesting are what ReadConfiguration's paths expect. An empty or bad path makes
-    ''' the writer throw, and that error is only logged.
+    ''' config/params nesting are what ReadConfiguration's paths expect. An empty or bad path, or a
+    ''' file that cannot be written, makes the writer throw; that error is logged and thrown again.
     ''' </summary>
     Public Sub WriteConfiguration()
         Try
@@ -247,6 +246,7 @@ Public Class clsConfXml
         Catch expXmlError As Exception
 
             EventErrorLogs.WriteErrorLog(expXmlError.Message & " caused error in clsConfXml:WriteConfiguration")
+            Throw
 
         Finally
             If Not myXmlTextWriter Is Nothing Then

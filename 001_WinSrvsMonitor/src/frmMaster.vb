@@ -321,6 +321,7 @@ Completed:
                 lPID = Shell(strBatchFile, 0, True)
 
             Catch ex As Exception
+                EventErrorLogs.WriteErrorLog(ex.Message)
             End Try
         End If
 
@@ -333,16 +334,16 @@ Completed:
     End Sub
 
     ''' <summary>
-    ''' Spins for 0.2 seconds of DateAndTime.Timer, which counts seconds since midnight. For
-    ''' example, a start at 3600.0 loops until 3600.2, with DoEvents keeping the form alive.
+    ''' Spins for 0.2 seconds of the UTC clock, which does not wrap at midnight, with DoEvents
+    ''' keeping the form alive.
     ''' </summary>
     Private Sub WaitFor()
         Dim nTime As Object
 
         'If we don't wait, installutil fails and the controller status fails.
-        nTime = Microsoft.VisualBasic.DateAndTime.Timer + 0.2
+        nTime = Date.UtcNow.AddSeconds(0.2)
 
-        Do While Microsoft.VisualBasic.DateAndTime.Timer < nTime
+        Do While Date.UtcNow < nTime
             Application.DoEvents()
         Loop
 
@@ -460,7 +461,7 @@ Completed:
                 myController.Stop()
                 Call SrvStatus(1)
             Catch ex As Exception
-
+                MsgBox("Could not stop service")
             End Try
         Else
             MsgBox("Could not stop service")
@@ -492,6 +493,7 @@ Completed:
             End With
         Catch ex As Exception
             EventErrorLogs.WriteErrorLog(ex.Message)
+            MsgBox("Could not save settings: " & ex.Message)
         End Try
 
     End Sub
@@ -517,8 +519,8 @@ Completed:
     End Sub
 
     ''' <summary>
-    ''' The button is disabled before saving. A failed write is only logged, so the button stays off
-    ''' until the next edit.
+    ''' The button is disabled before saving. A failed write is logged and shown, and the button stays
+    ''' off until the next edit.
     ''' </summary>
     Private Sub Apply_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Apply_Button.Click
         'Disable

@@ -198,45 +198,45 @@ Public Class SQLBackupService
 
             myXmlNodeReader = New XmlNodeReader(myXmlDocument.SelectSingleNode("config/params/processtime"))
             myXmlNodeReader.Read()
-            ' ReadInnerXml returns the raw markup, so a value that contains & or < comes back
-            ' escaped as &amp; or &lt;. This matters for passwords.
-            strIntervalTime = myXmlNodeReader.ReadInnerXml()
+            ' ReadString returns the text, so a value written escaped as &amp; or &lt; comes back
+            ' as & or <. This matters for passwords.
+            strIntervalTime = myXmlNodeReader.ReadString()
 
             myXmlNodeReader = New XmlNodeReader(myXmlDocument.SelectSingleNode("config/params/sqlmachine"))
             myXmlNodeReader.Read()
-            strSqlServer = myXmlNodeReader.ReadInnerXml()
+            strSqlServer = myXmlNodeReader.ReadString()
 
             myXmlNodeReader = New XmlNodeReader(myXmlDocument.SelectSingleNode("config/params/sqlusername"))
             myXmlNodeReader.Read()
-            strSqlUsername = myXmlNodeReader.ReadInnerXml()
+            strSqlUsername = myXmlNodeReader.ReadString()
 
             myXmlNodeReader = New XmlNodeReader(myXmlDocument.SelectSingleNode("config/params/sqlpassword"))
             myXmlNodeReader.Read()
-            strSqlPassword = myXmlNodeReader.ReadInnerXml()
+            strSqlPassword = myXmlNodeReader.ReadString()
 
             myXmlNodeReader = New XmlNodeReader(myXmlDocument.SelectSingleNode("config/params/backupdir"))
             myXmlNodeReader.Read()
-            strSqlSourceDir = myXmlNodeReader.ReadInnerXml()
+            strSqlSourceDir = myXmlNodeReader.ReadString()
 
             myXmlNodeReader = New XmlNodeReader(myXmlDocument.SelectSingleNode("config/params/ftpmachine"))
             myXmlNodeReader.Read()
-            strFTPServer = myXmlNodeReader.ReadInnerXml()
+            strFTPServer = myXmlNodeReader.ReadString()
 
             myXmlNodeReader = New XmlNodeReader(myXmlDocument.SelectSingleNode("config/params/ftpusername"))
             myXmlNodeReader.Read()
-            strFTPUsername = myXmlNodeReader.ReadInnerXml()
+            strFTPUsername = myXmlNodeReader.ReadString()
 
             myXmlNodeReader = New XmlNodeReader(myXmlDocument.SelectSingleNode("config/params/ftppassword"))
             myXmlNodeReader.Read()
-            strFTPPassword = myXmlNodeReader.ReadInnerXml()
+            strFTPPassword = myXmlNodeReader.ReadString()
 
             myXmlNodeReader = New XmlNodeReader(myXmlDocument.SelectSingleNode("config/params/ftpport"))
             myXmlNodeReader.Read()
-            strFTPPort = myXmlNodeReader.ReadInnerXml()
+            strFTPPort = myXmlNodeReader.ReadString()
 
             myXmlNodeReader = New XmlNodeReader(myXmlDocument.SelectSingleNode("config/params/ftpdestdir"))
             myXmlNodeReader.Read()
-            strFTPDestDir = myXmlNodeReader.ReadInnerXml()
+            strFTPDestDir = myXmlNodeReader.ReadString()
 
         Catch ex As Exception
             If bolDebug Then
