@@ -34,6 +34,7 @@ Public Class FtpUploadTests
     Public Sub Dispose() Implements IDisposable.Dispose
         ftp.Kill()
         ftp.WaitForExit()
+        Directory.Delete(root, True)
     End Sub
 
     <Fact>
@@ -47,6 +48,18 @@ Public Class FtpUploadTests
         Dim up As String = Path.Combine(root, "up")
         Assert.Equal(bytes, File.ReadAllBytes(Path.Combine(up, "sales_" & DateSuffix & ".dat")))
         Assert.Equal(bytes.Reverse(), File.ReadAllBytes(Path.Combine(up, "stock_" & DateSuffix & ".dat")))
+    End Sub
+
+    <Fact>
+    Public Sub ABackupOfMoreThanTwoGigabytesIsUploadedWhole()
+        Dim size As Long = 2L * 1024 * 1024 * 1024 + 1
+        Using big As FileStream = File.Create(Path.Combine(bak, "big.dat"))
+            big.SetLength(size)
+        End Using
+
+        RunOnce(ThisMinute(), "", "", "", bak, "127.0.0.1", "backup", "secret", port, "/up")
+
+        Assert.Equal(size, New FileInfo(Path.Combine(root, "up", "big_" & DateSuffix & ".dat")).Length)
     End Sub
 
     <Fact>

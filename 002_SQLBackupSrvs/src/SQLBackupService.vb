@@ -570,13 +570,13 @@ Public Class SQLBackupService
         Dim bytData(1024) As Byte
         Dim intResults As Integer
         Dim strResponse As String = ""
-        Dim tmrStart As Object = DateAndTime.Timer
-        tmrEnd = tmrStart + 1.0
+        Dim tmrStart As Object = Date.UtcNow
+        tmrEnd = tmrStart.AddSeconds(1.0)
 
-        ' Spins for about one second before reading. DateAndTime.Timer counts seconds since
+        ' Spins for about one second before reading, on the UTC clock, which does not wrap at
         ' midnight.
         Do
-        Loop While DateAndTime.Timer < tmrEnd
+        Loop While Date.UtcNow < tmrEnd
         ' Check to see if there is a working connection available.
         If blnIsConnected = False Then
             Throw New Exception("Connection Closed")
@@ -589,6 +589,7 @@ Public Class SQLBackupService
                 If bolDebug Then
                     WriteEventLog(ex.Message & " occurred in fnWaitForReply")
                 End If
+                Throw
             End Try
         Loop Until IsValidResponse(strResponse)
 
@@ -687,6 +688,7 @@ Public Class SQLBackupService
                 blnIsConnected = False
             End If
         End If
+        If Not blnIsConnected Then commandSocket.Close()
     End Function
 
     ' Upload function
@@ -782,6 +784,7 @@ Public Class SQLBackupService
             If bolDebug Then
                 WriteEventLog(ex.Message & " occurred in fnUploadFile")
             End If
+            DataSocket.Close()
             Return False
         End Try
 
@@ -792,9 +795,9 @@ Public Class SQLBackupService
         If Not shrtResponseType = 4 And Not shrtResponseType = 5 Then
 
             Try
-                ' The whole file is held in one array. A bound of TotalBytes gives TotalBytes + 1
-                ' elements, and only BytesSent bytes are sent.
-                Dim bytFileBuffer(TotalBytes) As Byte
+                ' The file is sent in pieces of at most 65536 bytes, so its size is not bound by
+                ' the largest array or Integer count.
+                Dim bytFileBuffer(65535) As Byte
 
                 ' Waiting for a connection from the server.
                 newSocket = DataSocket.Accept()
@@ -805,8 +808,11 @@ Public Class SQLBackupService
                 End If
                 ' Read data from local file into byte array
                 LocalFileStream.Seek(0, SeekOrigin.Begin)
-                BytesSent = LocalFileStream.Read(bytFileBuffer, 0, TotalBytes)
-                newSocket.Send(bytFileBuffer, BytesSent, SocketFlags.None)
+                BytesSent = LocalFileStream.Read(bytFileBuffer, 0, bytFileBuffer.Length)
+                Do While BytesSent > 0
+                    newSocket.Send(bytFileBuffer, BytesSent, SocketFlags.None)
+                    BytesSent = LocalFileStream.Read(bytFileBuffer, 0, bytFileBuffer.Length)
+                Loop
 
             Catch ex As Exception
                 If bolDebug Then
@@ -815,6 +821,7 @@ Public Class SQLBackupService
             Finally
                 Try
                     newSocket.Shutdown(SocketShutdown.Both)
+                    newSocket.Close()
                     LocalFileStream.Close()
                 Catch
                     newSocket.Close()
@@ -826,6 +833,9 @@ Public Class SQLBackupService
             ' the file, so the data socket is shut down above before the final transfer reply is
             ' awaited here.
             fnWaitForReply()
+            LocalFileStream.Close()
+            DataSocket.Close()
+        Else
             LocalFileStream.Close()
             DataSocket.Close()
         End If
