@@ -833,12 +833,9 @@ Public Class SQLBackupService
             ' the file, so the data socket is shut down above before the final transfer reply is
             ' awaited here.
             fnWaitForReply()
-            LocalFileStream.Close()
-            DataSocket.Close()
-        Else
-            LocalFileStream.Close()
-            DataSocket.Close()
         End If
+        LocalFileStream.Close()
+        DataSocket.Close()
         ' The result reflects only the last reply received, which is the transfer completion when
         ' the upload ran.
         If Not shrtResponseType = 4 And Not shrtResponseType = 5 Then
