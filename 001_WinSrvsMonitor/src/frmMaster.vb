@@ -92,7 +92,7 @@ Public Class frmMaster
             myController.Refresh()
 
             'Retrieve status.
-            Dim intCurrentStatus As String = myController.Status.ToString
+            Dim strCurrentStatus As String = myController.Status.ToString
 
             'Set fields.
             txtService.Text = "INSTALLED"
