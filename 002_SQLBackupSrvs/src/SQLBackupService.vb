@@ -380,7 +380,7 @@ Public Class SQLBackupService
         Try
             ' The returned status is not checked here. UploadBackupDir checks the connection flag
             ' itself and returns early when it is not set.
-            Dim varReturn As String = fnOpenConnection()
+            fnOpenConnection()
             ' "I" selects a binary transfer. Any other value sends the files as ASCII.
             UploadBackupDir(strSqlSourceDir, "I", strFTPDestDir)
 
