@@ -905,17 +905,15 @@ Public Class SQLBackupService
         Dim strFileNames() As String
         Dim strSourceName As String
         Dim strDestName As String
-        Dim strTmpName As String
 
         Try
             strFileNames = Directory.GetFiles(strSqlSourceDir, "*.dat")
             For Each strSourceName In strFileNames
-                strTmpName = strSourceName
                 ' "C:\bak\sales.dat" becomes "C:\bak\sales_" plus the date digits plus ".bkf".
                 strDestName = Left(strSourceName, strSourceName.Length - 4) & "_" & Month(DateTime.Now()).ToString & Day(DateTime.Now()).ToString & Year(DateTime.Now()).ToString & ".bkf"
                 ' Rename throws if the target already exists. Because the loop sits inside the
                 ' Try, the remaining files are then left unrenamed.
-                Rename(strTmpName, strDestName)
+                Rename(strSourceName, strDestName)
             Next
         Catch ex As Exception
             WriteEventLog(ex.Message)
