@@ -338,7 +338,7 @@ Completed:
     ''' keeping the form alive.
     ''' </summary>
     Private Sub WaitFor()
-        Dim nTime As Object
+        Dim nTime As Date
 
         'If we don't wait, installutil fails and the controller status fails.
         nTime = Date.UtcNow.AddSeconds(0.2)

@@ -564,14 +564,13 @@ Public Class SQLBackupService
     ' Wait for reply function.
     ' Purpose: Waits for a response from the server after issuing a command
     Private Function fnWaitForReply()
-        Dim tmrEnd As Object
+        Dim tmrEnd As Date
         ' A VB array bound of 1024 holds 1025 bytes, and only one Receive is kept, so at most 1025
         ' bytes of a reply are read per wait.
         Dim bytData(1024) As Byte
         Dim intResults As Integer
         Dim strResponse As String = ""
-        Dim tmrStart As Object = Date.UtcNow
-        tmrEnd = tmrStart.AddSeconds(1.0)
+        tmrEnd = Date.UtcNow.AddSeconds(1.0)
 
         ' Spins for about one second before reading, on the UTC clock, which does not wrap at
         ' midnight.
