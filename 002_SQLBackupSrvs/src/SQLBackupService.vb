@@ -774,7 +774,7 @@ Public Class SQLBackupService
             WriteEventLog("STOR " & strRemoteFile)
         End If
 
-        Dim LocalFileAttributes As FileAttribute = _
+        Dim LocalFileAttributes As FileAttributes = _
         File.GetAttributes(strLocalFile)
 
         Try
