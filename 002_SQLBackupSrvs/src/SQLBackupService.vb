@@ -403,7 +403,7 @@ Public Class SQLBackupService
         Dim intTransmissionTries As Integer = 1
         Dim strRemoteFilename As String
         Dim strOrginalFilename As String
-        Dim intReturnValue As Integer
+        Dim intFileCount As Integer
         Dim intCounter As Integer
 
         Try
@@ -420,12 +420,12 @@ Public Class SQLBackupService
             If strServerDirectoryPath <> "/" Then fnChangeToDir(strServerDirectoryPath)
 
             strFileNames = Directory.GetFiles(strDirectoryName)
-            intReturnValue = strFileNames.Length
+            intFileCount = strFileNames.Length
             If bolDebug Then
-                WriteEventLog("SQLBackupService started uploading " & intReturnValue.ToString & " files")
+                WriteEventLog("SQLBackupService started uploading " & intFileCount.ToString & " files")
             End If
-            If intReturnValue > 0 Then
-                For intCounter = 0 To intReturnValue - 1
+            If intFileCount > 0 Then
+                For intCounter = 0 To intFileCount - 1
                     ' Removing the prefix works only when the configured directory has no trailing
                     ' separator. Otherwise the whole path is kept as the file name.
                     strOrginalFilename = strFileNames(intCounter).Replace(strDirectoryName & Path.DirectorySeparatorChar, "")
